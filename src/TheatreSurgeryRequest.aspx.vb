@@ -14,7 +14,7 @@ Imports System.Math
 Imports System.Net.Mail
 Imports Microsoft.ReportingServices.RdlExpressions.ExpressionHostObjectModel
 
-Partial Class Theatre_TheatreSurgeryRequest
+Partial Public Class Theatre_TheatreSurgeryRequest
     Inherits System.Web.UI.Page
 #Region " Enabling Room Registration "
     Public EnablePatientReg As String
@@ -25,7 +25,7 @@ Partial Class Theatre_TheatreSurgeryRequest
     Public AdmissionTypeReq As String
     Public SurgeryOtherDet As String
 #End Region
-    Private _genFun As GenFunction
+    Private _genFun As New GenFunction
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             _genFun.CheckSession()
@@ -79,7 +79,8 @@ Partial Class Theatre_TheatreSurgeryRequest
                 End If
             Else
                 txtpatientId.Visible = False
-                ' The label shows hdnID, not the Pt_no query value.
+                ' The label shows hdnID, which takes the Pt_no query value.
+                hdnID.Value = Request.QueryString("Pt_no")
                 lblPtno.InnerText = hdnID.Value
                 _genFun.RunScript(Me, "$('#lblPtno').css( 'display','block' );", True)
                 imgsearch.Visible = False
@@ -155,5 +156,30 @@ Partial Class Theatre_TheatreSurgeryRequest
     Protected WithEvents form1 As HtmlForm
 #End Region
 #End Region
+    Private Sub BindDataTableColumns()
+        If ViewState("SurgeryTable") Is Nothing Then
+            Dim dt As New DataTable
+            dt.Columns.Add("SurgeryCode")
+            dt.Columns.Add("SurgeryName")
+            ViewState("SurgeryTable") = dt
+        End If
+    End Sub
+    Private Sub FillRepeater(ByVal dt As DataTable)
+        If IsNothing(dt) Then
+            dt = ViewState("SurgeryTable")
+        End If
+        RptAddSurgery.DataSource = dt
+        RptAddSurgery.DataBind()
+    End Sub
+    Private Sub CleanLabels()
+        lblPtno.InnerText = ""
+    End Sub
+    Private Sub LoadPatientInfo(ByVal dtPatient As DataTable, ByVal ptNo As String, ByVal ptName As String, ByVal ptAge As String)
+        If Not IsNothing(dtPatient) AndAlso dtPatient.Rows.Count > 0 Then
+            ptNo = dtPatient.Rows(0).Item("PtNo").ToString
+        End If
+        txtpatientId.Value = ptNo
+        hdnID.Value = ptNo
+    End Sub
 
 End Class
