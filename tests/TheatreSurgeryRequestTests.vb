@@ -27,20 +27,19 @@ Public Class TheatreSurgeryRequestTests
         Return Client.GetStringAsync(Url + query).Result
     End Function
 
-    Private Shared Sub AssertMandatoryAnaesthesia(html As String, mandatory As Boolean)
-        For Each id In {"TxtAnaesthesiaType", "TxtAnaesthesiologist"}
-            Assert.Equal(mandatory, Regex.IsMatch(html, "id=""" + id + """[^>]*class=""[^""]*Mandatory"))
-        Next
-    End Sub
-
-    <Fact>
-    Public Sub AllSwitchesOnShowNonConfirmedNewPatientAndMandatoryAnaesthesia()
-        SetSwitches("Y")
+    <Theory>
+    <InlineData("Y", True)>
+    <InlineData("N", False)>
+    <InlineData(Nothing, False)>
+    Public Sub SwitchesDecideNonConfirmedNewPatientAndMandatoryFields(value As String, switchedOn As Boolean)
+        SetSwitches(value)
         Dim html = GetPage()
-        Assert.Contains("id=""chkNonConfirmed""", html)
-        Assert.Contains("id=""divNewPatient""", html)
-        AssertMandatoryAnaesthesia(html, True)
-        Assert.DoesNotContain(SurDateMandatory, html)
+        Assert.Equal(switchedOn, html.Contains("id=""chkNonConfirmed"""))
+        Assert.Equal(switchedOn, html.Contains("id=""divNewPatient"""))
+        For Each id In {"TxtAnaesthesiaType", "TxtAnaesthesiologist"}
+            Assert.Equal(switchedOn, Regex.IsMatch(html, "id=""" + id + """[^>]*class=""[^""]*Mandatory"))
+        Next
+        Assert.Equal(Not switchedOn, html.Contains(SurDateMandatory))
     End Sub
 
     <Fact>
@@ -67,18 +66,6 @@ Public Class TheatreSurgeryRequestTests
         SetSwitches("Y")
         Assert.DoesNotContain("id=""CloseButton""", GetPage("?PB=1"))
         Assert.Contains("id=""CloseButton""", GetPage())
-    End Sub
-
-    <Theory>
-    <InlineData("N")>
-    <InlineData(Nothing)>
-    Public Sub SwitchesOffOrNoRowHideOptionsAndMakeSurgeryDateMandatory(value As String)
-        SetSwitches(value)
-        Dim html = GetPage()
-        Assert.DoesNotContain("id=""chkNonConfirmed""", html)
-        Assert.DoesNotContain("id=""divNewPatient""", html)
-        AssertMandatoryAnaesthesia(html, False)
-        Assert.Contains(SurDateMandatory, html)
     End Sub
 
     <Fact>
