@@ -74,7 +74,7 @@ Partial Public Class Theatre_TheatreSurgeryRequest
                 imgsearch.Visible = True
                 ' A non-empty PB value hides the close button. With no PB value, the button keeps
                 ' its markup visibility.
-                If Not IsNothing(Request("PB")) AndAlso Request("PB").ToString.Trim.Length > 0 Then
+                If Not IsNothing(Request("PB")) AndAlso Request("PB").Trim.Length > 0 Then
                     CloseButton.Visible = False
                 End If
             Else
